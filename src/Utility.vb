@@ -64,10 +64,11 @@ Namespace Global.Utility
                 Return defaultValue
             End Function
             Public Shared Function CBool_(value As Object, defaultValue As Boolean) As Boolean
+                Dim text As String = Metin(value)
                 Dim result As Boolean
-                If Boolean.TryParse(Metin(value), result) Then Return result
+                If Boolean.TryParse(text, result) Then Return result
                 Dim number As Decimal
-                If Decimal.TryParse(Metin(value), NumberStyles.Float, CultureInfo.InvariantCulture, number) Then Return number <> 0
+                If Decimal.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, number) Then Return number <> 0
                 Return defaultValue
             End Function
         End Class
