@@ -220,11 +220,11 @@ Public Class Belge
                 PayableAmount = TaxInclusiveAmount - KdvToplam - OtvToplam - TefkifatToplam
                 PayableAmount = Aritmetik.GetInstance.Yuvarla(PayableAmount)
                 'NOT: tevkifat toplamada geliyor. Kdv ve Ötvden sonra düşülecek !
-                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & PayableAmount & ",1," & DovizAdId & ")").Value
+                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & PayableAmount.ToString(CultureInfo.InvariantCulture) & ",1," & DovizAdId & ")").Value
             Else
                 ' The amount in words is computed by a database function from the rounded
                 ' GENELTOPLAM in the currency given by DovizAdId.
-                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & Aritmetik.GetInstance.Yuvarla(Geneltoplam) & ",1," & DovizAdId & ")").Value
+                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & Aritmetik.GetInstance.Yuvarla(Geneltoplam).ToString(CultureInfo.InvariantCulture) & ",1," & DovizAdId & ")").Value
             End If
         End Using
     End Sub
@@ -311,9 +311,9 @@ Public Class Belge
                 PayableAmount = TaxInclusiveAmount - KdvToplam - OtvToplam - TefkifatToplam
                 PayableAmount = Aritmetik.GetInstance.Yuvarla(PayableAmount)
                 'NOT: tevkifat toplamada geliyor. Kdv ve Ötvden sonra düşülecek !
-                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & PayableAmount & ",1," & DovizAdId & ")").Value
+                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & PayableAmount.ToString(CultureInfo.InvariantCulture) & ",1," & DovizAdId & ")").Value
             Else
-                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & Aritmetik.GetInstance.Yuvarla(Geneltoplam) & ",1," & DovizAdId & ")").Value
+                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & Aritmetik.GetInstance.Yuvarla(Geneltoplam).ToString(CultureInfo.InvariantCulture) & ",1," & DovizAdId & ")").Value
             End If
         End Using
     End Sub
@@ -388,9 +388,9 @@ Public Class Belge
                 PayableAmount = TaxInclusiveAmount - KdvToplam - OtvToplam - TefkifatToplam
                 PayableAmount = Aritmetik.GetInstance.Yuvarla(PayableAmount)
                 'NOT: tevkifat toplamada geliyor. Kdv ve Ötvden sonra düşülecek !
-                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & PayableAmount & ",1," & DovizAdId & ")").Value
+                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & PayableAmount.ToString(CultureInfo.InvariantCulture) & ",1," & DovizAdId & ")").Value
             Else
-                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & Aritmetik.GetInstance.Yuvarla(Geneltoplam) & ",1," & DovizAdId & ")").Value
+                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & Aritmetik.GetInstance.Yuvarla(Geneltoplam).ToString(CultureInfo.InvariantCulture) & ",1," & DovizAdId & ")").Value
             End If
             ' The last space-separated token becomes the surname and the rest the first name. "A B
             ' C" gives surname "C" and first name "A B". A single token fills both fields with the
@@ -506,9 +506,9 @@ Public Class Belge
                 PayableAmount = TaxInclusiveAmount - KdvToplam - OtvToplam - TefkifatToplam
                 PayableAmount = Aritmetik.GetInstance.Yuvarla(PayableAmount)
                 'NOT: tevkifat toplamada geliyor. Kdv ve Ötvden sonra düşülecek !
-                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & PayableAmount & ",1," & DovizAdId & ")").Value
+                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & PayableAmount.ToString(CultureInfo.InvariantCulture) & ",1," & DovizAdId & ")").Value
             Else
-                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & Aritmetik.GetInstance.Yuvarla(Geneltoplam) & ",1," & DovizAdId & ")").Value
+                Yaziyla = DataLayer.GetInstance().GetString("SELECT [dbo].[RAKAMYAZIYA] (" & Aritmetik.GetInstance.Yuvarla(Geneltoplam).ToString(CultureInfo.InvariantCulture) & ",1," & DovizAdId & ")").Value
             End If
 
             ' The withholding rates and amounts are read after the payable amount and do not

@@ -26,17 +26,29 @@ Public Class BelgeTests
         Return New Belge(1, "SABIT", tip, New GondericiInfo())
     End Function
 
-    <Fact>
-    Public Sub Fatura_ToplamlarAlttipi5VeYaziyla()
+    ''' <summary>
+    ''' Built under the Turkish culture, whose decimal separator is a comma, with kuruş in the payable amount.
+    ''' </summary>
+    <Theory>
+    <InlineData(5, 81.5, "seksen bir lira elli kuruş")>
+    <InlineData(0, 99.5, "doksan dokuz lira elli kuruş")>
+    Public Sub Fatura_ToplamlarAlttipi5VeYaziyla(altTipi As Integer, odenecek As Decimal, yaziyla As String)
         Veritabani("UPDATE FIS SET SATIR_TOPLAM=100, SATIR_ISKONTO_TOPLAM=5, FIS_ISKONTO_TOPLAM=5, KDV_TOPLAM=18,
-                TEFKIFAT_TOPLAM=9, GENELTOPLAM=99, FIS_ALT_TIPI=5, E_FATURA_BELGE_NO_GEICICI='ABC2026000000123';
+                TEFKIFAT_TOPLAM=8.5, GENELTOPLAM=99.5, FIS_ALT_TIPI=@p0, E_FATURA_BELGE_NO_GEICICI='ABC2026000000123';
             INSERT INTO FIS_DETAY (FIS_ID, AD, TUTAR, TOPLAM_SATIR_ISKONTOSU, TOPLAM_KDV, TOPLAM_KDV_MATRAHI, TOPLAM_TEVKIF, KDV_TOPTAN) VALUES
-                (1, 'Kalem', 60, 3, 10.8, 54, 5.4, 20), (1, 'Defter', 40, 2, 7.2, 36, 3.6, 20);" & Adresler)
-        Dim belge = Olustur(Enumlar.BelgeOlusturmaTipi.Fatura)
+                (1, 'Kalem', 60, 3, 10.8, 54, 5.1, 20), (1, 'Defter', 40, 2, 7.2, 36, 3.4, 20);" & Adresler, altTipi)
+        Dim kultur = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("tr-TR")
+        Dim belge As Belge
+        Try
+            belge = Olustur(Enumlar.BelgeOlusturmaTipi.Fatura)
+        Finally
+            Globalization.CultureInfo.CurrentCulture = kultur
+        End Try
         Assert.Equal("ABC2026000000123", belge.EBelgeNo)
         Assert.Equal(2, belge.Satirlar.Count)
-        Assert.Equal({100D, 90D, 108D, 10D, 81D}, {belge.LineExtensionAmount, belge.TaxExclusiveAmount, belge.TaxInclusiveAmount, belge.AllowanceTotalAmount, belge.PayableAmount})
-        Assert.Equal("seksen bir lira", belge.Yaziyla)
+        Assert.Equal({100D, 90D, 108D, 10D, odenecek}, {belge.LineExtensionAmount, belge.TaxExclusiveAmount, belge.TaxInclusiveAmount, belge.AllowanceTotalAmount, belge.PayableAmount})
+        Assert.Equal(yaziyla, belge.Yaziyla)
         Assert.Equal({"Atatürk Cad. 1", "Ankara", "Çankaya", "06420"}, {belge.Alici.Adress, belge.Alici.Il, belge.Alici.Ilce, belge.Alici.PostaKodu})
     End Sub
 
