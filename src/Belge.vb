@@ -130,8 +130,7 @@ Public Class Belge
     Private Sub InitFatura(fis As Long, belgeNoSabiti As String, info As GondericiInfo)
         Id = fis
         EBelgeNo = belgeNoSabiti
-        Dim reader = DataLayer.GetInstance()
-        Using dt = reader.GetDataTable("EXEC E_FATURA_FIS @ID=" & fis).Value
+        Using dt = DataLayer.GetInstance().GetDataTable("EXEC E_FATURA_FIS @ID=" & fis).Value
             ' The procedure must return at least one row. An empty result fails on Rows(0) before
             ' any field is set.
             Dim fisDr As DataRow = dt.Rows(0)
@@ -231,8 +230,7 @@ Public Class Belge
     Private Sub InitAdisyon(fis As Long, belgeNoSabiti As String, info As GondericiInfo)
         Id = fis
         EBelgeNo = belgeNoSabiti
-        Dim reader = DataLayer.GetInstance()
-        Using dt = reader.GetDataTable("EXEC E_FATURA_FIS_ADISYON @ID=" & fis).Value
+        Using dt = DataLayer.GetInstance().GetDataTable("EXEC E_FATURA_FIS_ADISYON @ID=" & fis).Value
             Dim fisDr As DataRow = dt.Rows(0)
             _fisTarihi = Sabitler.Conv.CDate_(fisDr("FIS_TARIHI"))
             If _fisTarihi > Date.Now Then Throw New UtilityException("Belge tarihi bugün'den büyük olamaz !!!")
@@ -320,8 +318,7 @@ Public Class Belge
     Private Sub InitIrsaliye(fis As Long, belgeNoSabiti As String, info As GondericiInfo)
         Id = fis
         EBelgeNo = belgeNoSabiti
-        Dim reader = DataLayer.GetInstance()
-        Using dt = reader.GetDataTable("EXEC E_IRSALIYE_FIS @ID=" & fis).Value
+        Using dt = DataLayer.GetInstance().GetDataTable("EXEC E_IRSALIYE_FIS @ID=" & fis).Value
             Dim fisDr As DataRow = dt.Rows(0)
             _fisTarihi = Sabitler.Conv.CDate_(fisDr("FIS_TARIHI"))
             If _fisTarihi > Date.Now Then Throw New UtilityException("Belge tarihi bugün'den büyük olamaz !!!")
@@ -447,8 +444,7 @@ Public Class Belge
     Private Sub InitMustahsil(fis As Long, belgeNoSabiti As String)
         Id = fis
         EBelgeNo = belgeNoSabiti
-        Dim reader = DataLayer.GetInstance()
-        Using dt = reader.GetDataTable("EXEC E_MUSTAHSIL_FIS @ID=" & fis).Value
+        Using dt = DataLayer.GetInstance().GetDataTable("EXEC E_MUSTAHSIL_FIS @ID=" & fis).Value
             Dim fisDr As DataRow = dt.Rows(0)
             FisTuru = Sabitler.Conv.Clng_(fisDr("FIS_TURU"), 0)
             Cari = Sabitler.Conv.Clng_(fisDr("CARI"), 0)
@@ -534,8 +530,7 @@ Public Class Belge
         Return result
     End Function
     Private Sub SetVergiler()
-        Dim reader = DataLayer.GetInstance()
-        Using dt = reader.GetDataTable("EXEC E_FATURA_FIS_VERGILER @ID=" & Id).Value
+        Using dt = DataLayer.GetInstance().GetDataTable("EXEC E_FATURA_FIS_VERGILER @ID=" & Id).Value
             For Each dr As DataRow In dt.Rows
                 Dim kdvOran As Decimal = Sabitler.Conv.Cdec_(dr("KDV_TOPTAN"))
                 Dim muafiyetKodu As String = dr("MUHAFIYET_KODU").ToString.Trim
