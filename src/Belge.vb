@@ -358,7 +358,7 @@ Public Class Belge
             Uid = fisDr("E_FATURA_GIDIS_KODU_GECICI").ToString()
             GeciciBelgeNo = fisDr("E_FATURA_BELGE_NO_GEICICI").ToString()
             _fisBasimTipi = Sabitler.Conv.Cint_(fisDr("FIS_BASIM_TIPI"), 0)
-            FisAltTipi = Sabitler.Conv.Clng_(fisDr("FIS_ALT_TIPI").ToString(), 0)
+            FisAltTipi = Sabitler.Conv.Clng_(fisDr("FIS_ALT_TIPI"), 0)
             AsilSaticiCarisi = Sabitler.Conv.Clng_(fisDr("ASIL_SATICI_CARISI"), 0)
             SevkNedeni = fisDr("SEVK_NEDENI").ToString()
             Using detay_dt = DataLayer.GetInstance.GetDataTable("EXEC E_FATURA_FIS_DETAY @ID=" & fis).Value
@@ -482,7 +482,7 @@ Public Class Belge
             Uid = fisDr("E_FATURA_GIDIS_KODU_GECICI").ToString()
             GeciciBelgeNo = fisDr("E_FATURA_BELGE_NO_GEICICI").ToString()
             _fisBasimTipi = Sabitler.Conv.Cint_(fisDr("FIS_BASIM_TIPI"), 0)
-            FisAltTipi = Sabitler.Conv.Clng_(fisDr("FIS_ALT_TIPI").ToString(), 0)
+            FisAltTipi = Sabitler.Conv.Clng_(fisDr("FIS_ALT_TIPI"), 0)
             Using detay_dt = DataLayer.GetInstance.GetDataTable("EXEC E_FATURA_FIS_DETAY @ID=" & fis).Value
                 For Each dr As DataRow In detay_dt.Rows
                     Satirlar.Add(New Satir(dr, Me))
